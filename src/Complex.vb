@@ -601,12 +601,15 @@ Imports complexplanner.mdlMain
 
 
     ''' <summary>
-    ''' Re-keys a building in _Fabs after its ID has changed. oldID must be present.
+    ''' Re-keys a building in _Fabs and among its product's factories after its ID has changed.
+    ''' oldID must be present.
     ''' </summary>
     Sub PatchID(ByVal oldID As Integer)
         Dim f As tFactory = _Fabs(oldID)
         _Fabs.Remove(oldID)
         _Fabs.Add(f.ID, f)
+        f.Product.Factories.Remove(oldID)
+        f.Product.Factories.Add(f.ID, f)
         f = Nothing
     End Sub
 

@@ -40,7 +40,7 @@ Public Class VirtualProperty
 		Return False
 	End Function
 	Public Overrides Function GetValue(ByVal component As Object) As Object
-		Select Case Name
+		Select Case m_pd.Name
 			' These names share one underlying property. CurrentID is set first so the wrapped get
 			' runs with this descriptor's ID, and the component must then be a Complex or the cast
 			' throws.
@@ -54,7 +54,7 @@ Public Class VirtualProperty
 		m_pd.ResetValue(component)
 	End Sub
 	Public Overrides Sub SetValue(ByVal component As Object, ByVal value As Object)
-		Select Case Name
+		Select Case m_pd.Name
 			' As in GetValue, the ID is set before the wrapped set runs.
 			Case "PR", "sPRBay", "sPRSell", "RES"
 				CType(component, Complex).CurrentID = m_ID
@@ -105,7 +105,8 @@ Public Class VirtualProperty
 	End Function
 	Public Overrides ReadOnly Property Name() As String
 		Get
-			Return m_pd.Name
+			' A row per ware has a name of its own, since a grid may find its rows by name.
+			Return m_pd.Name & If(m_ID = 0, "", CStr(m_ID))
 		End Get
 	End Property
 	Public Overrides ReadOnly Property Description() As String

@@ -46,17 +46,18 @@ Public Class tFactory
             _Name = CStr(res(0)(2))
             _ShipYards = CStr(res(0)(15))
         End If
+        _Name &= PostPend
 
         _Rase = mdlMain.GetRaseString(CByte(res(0)(3)))
         _Notoriety = mdlMain.GetNotorietyString(CByte(res(0)(6)), CByte(res(0)(3)))
 
         If _Node Is Nothing Then
-            _Node = New TreeNode(String.Format("{0}" & "x" & "{1}{2}", _Count, Me._Name, PostPend))
+            _Node = New TreeNode(String.Format("{0}" & "x" & "{1}", _Count, Me._Name))
             _Node.Tag = New MyTag(_ID, MyTag.eType.Factory)
             _Node.ImageIndex = CByte(res(0)(3)) + 8
             _Node.SelectedImageIndex = _Node.ImageIndex
         Else
-            _Node.Text = String.Format("{0}" & "x" & "{1}{2}", _Count, Me._Name, PostPend)
+            _Node.Text = String.Format("{0}" & "x" & "{1}", _Count, Me._Name)
         End If
 
         ' Factories with a zero cycle have no product and no resources, so only producing

@@ -1,0 +1,32 @@
+Public Class LanguageTests
+    <Fact> Public Sub EnglishRenamesTreeAndCatalogue()
+        Dim f As frmMain = NewMain()
+        f.mnuNew.PerformClick()
+        AddFromCatalogue(f, 10)
+        CurComplex.Nodes.Add(Current.AddMine(30, 10))
+        Dim b As frmBrowse = Catalogue(f)
+        f.mnuEng.PerformClick()
+        Assert.Equal("1xSolar Power Plant", CurComplex.Nodes(0).Text)
+        Assert.Equal("1xOre Mine (x10)", CurComplex.Nodes(1).Text)
+        Assert.Equal("Argon", b.TV.Nodes(0).Text)
+        Assert.Equal("Goner", FindNode(b.TV.Nodes, 2001).Parent.Text)
+        Assert.Equal("Solar Power Plant - price: 846000 cr.", FindNode(b.TV.Nodes, 10).Text)
+        Assert.Contains("Energy Cells", f.txtReport.Text)
+        Assert.True(f.mnuEng.Checked)
+        Assert.False(f.mnuRus.Checked)
+    End Sub
+
+    <Fact> Public Sub ConfigKeepsLanguageAndCataloguePlace()
+        Dim f As frmMain = NewMain()
+        f.mnuEng.PerformClick()
+        Dim b As frmBrowse = Catalogue(f)
+        b.Location = New Point(150, 60)
+        b.Size = New Size(500, 600)
+        f = NewMain(False)
+        Assert.True(f.mnuEng.Checked)
+        b = Catalogue(f)
+        Assert.Equal(New Point(150, 60), b.Location)
+        Assert.Equal(New Size(500, 600), b.Size)
+        Assert.Equal("Argon", b.TV.Nodes(0).Text)
+    End Sub
+End Class
