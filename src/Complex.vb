@@ -389,6 +389,13 @@ Imports complexplanner.mdlMain
                 _Factories(i).PatchID(((_Factories(i).ID - 1000 - CType(_Factories(i), tMine).Yeld) * 1000) + (CType(_Factories(i), tMine).Yeld))
             End If
             fusecount = _Factories(i).Count
+            If _Factories(i).Product Is Nothing Then
+                ' A building that makes nothing has no wares to carry over.
+                _Factories(i) = New tFactory(_Factories(i).ID)
+                _Factories(i).Count = fusecount
+                _Fabs.Add(_Factories(i).ID, _Factories(i))
+                Continue For
+            End If
             usePR = _Factories(i).Product.Price
             isNPCPR = _Factories(i).Product.NPCTrade
             ReDim fuseRS(_Factories(i).bRes.Length - 1)
@@ -443,6 +450,9 @@ Imports complexplanner.mdlMain
                 _Factories.RemoveAt(i)
             End If
         Next
+        _Fabs.Remove(f.ID)
+        ' A building that makes nothing has no wares to update.
+        If f.Product Is Nothing Then Exit Sub
         f.Product.ClearFactory(f)
         ' When nothing else makes the product, a final product leaves _Ware and an intermediate
         ' reverts to a purchased resource.
@@ -466,7 +476,6 @@ Imports complexplanner.mdlMain
                     End If
             End Select
         Next
-        _Fabs.Remove(f.ID)
         ComputeMake()
     End Sub
 

@@ -7,6 +7,7 @@ Public Class FileTests
         CurComplex.Nodes.Add(Current.AddMine(31, 40))
         f.mnuNew.PerformClick()
         AddFromCatalogue(f, 40, 3)
+        AddFromCatalogue(f, 2001)
         Dim tree As String = TreeText(f.TV.Nodes)
         Dim report As String = Complexes.ToString2
         Dim file As String = IO.Path.GetTempFileName
