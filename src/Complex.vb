@@ -509,12 +509,13 @@ Imports complexplanner.mdlMain
             f = New tFactory(id)
             ' Products 2023 and 2033 are added as mines, one per entered content value. Values
             ' outside 1..1000 are skipped and leave an empty slot in the returned array.
-            ' Non-numeric input makes CInt throw and yields an empty array.
+            ' Non-numeric input makes CInt throw, and only the mines added before it are returned.
             If Not (f.Product Is Nothing) AndAlso (((f.Product.ID = 2023) Or (f.Product.ID = 2033))) Then
+                Dim nds() As TreeNode = New TreeNode() {}
                 Try
                     Dim s() As String = Split(InputBox("Введите содержание астероида одним целым числом" & vbCrLf & "или содержание нескольких астероидов через запятую:", , 0), ",")
                     Dim i As Integer
-                    Dim nds(s.Length - 1) As TreeNode
+                    ReDim nds(s.Length - 1)
                     For i = 0 To s.Length - 1
                         If CInt(s(i)) > 0 AndAlso CInt(s(i)) <= 1000 Then
                             nds(i) = AddMine(id, CInt(s(i)))
@@ -522,7 +523,7 @@ Imports complexplanner.mdlMain
                     Next
                     Return nds
                 Catch exp As Exception
-                    Return New TreeNode() {}
+                    Return nds
                 End Try
             Else
                 f.Count += count
@@ -713,7 +714,7 @@ Imports complexplanner.mdlMain
                             Dim holder As SingleFab
                             Dim l, m As Short
                             For l = 0 To intDemp - 2
-                                For m = 1 To intDemp - 1
+                                For m = l + 1 To intDemp - 1
                                     If arrSingleDemp(l).dblTmV > arrSingleDemp(m).dblTmV Then
                                         holder = arrSingleDemp(l)
                                         arrSingleDemp(l) = arrSingleDemp(m)
@@ -740,7 +741,7 @@ Imports complexplanner.mdlMain
                             j = 0
 
                             For m = 0 To intDemp - 1
-                                ReDim arrDemp(j).arrNum(arrDVP(j) - 1)
+                                If l = 0 Then ReDim arrDemp(j).arrNum(arrDVP(j) - 1)
                                 arrDemp(j).arrNum(l) = arrSingleDemp(m).intNum
                                 arrDemp(j).intCount = arrDemp(j).intCount + 1
                                 arrDemp(j).intSum = arrDemp(j).intSum + arrSingleDemp(m).intFC
@@ -759,7 +760,7 @@ Imports complexplanner.mdlMain
                             tDempMoney = tPoyasMoney
                             Dim p As Short
 
-                            For l = 0 To j - 1 'MULTIPLE
+                            For l = 0 To j 'MULTIPLE
                                 If arrDemp(l).dblSum <= tDempMoney Then
                                     'проверка на норм пояс
                                     tDempMoney -= arrDemp(l).dblSum

@@ -22,6 +22,7 @@ Public Class frmBrowse
     Private es As TreeNode
     Private et As TreeNode
     Private eg As TreeNode
+    Private EN As TreeNode
 
     ''' <summary>
     ''' Renames race branches and refreshes every factory node. BeginUpdate keeps the tree from
@@ -74,6 +75,7 @@ Public Class frmBrowse
         For Each n As TreeNode In eg.Nodes
             RefreshFData(n)
         Next
+        EN.Text = IIf(CFG.Language = config.lng.Rus, "Нестандартные", "Nonstandard")
         TV.EndUpdate()
     End Sub
 
@@ -132,8 +134,7 @@ Public Class frmBrowse
         et = t.Clone
         eg = New TreeNode(IIf(CFG.Language = config.lng.Rus, "Гонер", "Goner"))
         eg.ImageIndex = 15 : eg.SelectedImageIndex = 15
-        ' Local, so RefreshLng cannot rename it.
-        Dim EN As New TreeNode(IIf(CFG.Language = config.lng.Rus, "Нестандартные", "Nonstandard"))
+        EN = New TreeNode(IIf(CFG.Language = config.lng.Rus, "Нестандартные", "Nonstandard"))
         For i As Int32 = 0 To DB.Tables(0).Rows.Count - 1
             With DB.Tables(0)
                 Dim F As tFactory = New tFactory(.Rows(i)(0))

@@ -52,9 +52,11 @@ Module mdlMain
     Public Function LoadData(ByVal filename As String) As Boolean
         Dim fs As New IO.FileStream(filename, IO.FileMode.OpenOrCreate, IO.FileAccess.Read, IO.FileShare.ReadWrite)
         Dim bf As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+        bf.Binder = New DataBinder
         Try
             Complexes = bf.Deserialize(fs)
         Catch ex As Exception
+            fs.Close()
             MsgBox("Неудалось открыть! Возможно файл повреждён...", MsgBoxStyle.Exclamation)
             Return False
         End Try
@@ -70,9 +72,11 @@ Module mdlMain
         Dim nTemp As Complex
         Dim fs As New IO.FileStream(filename, IO.FileMode.OpenOrCreate, IO.FileAccess.Read, IO.FileShare.ReadWrite)
         Dim bf As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+        bf.Binder = New DataBinder
         Try
             nTemp = DirectCast(bf.Deserialize(fs), Complex)
         Catch ex As Exception
+            fs.Close()
             Return Nothing
         End Try
         fs.Close()
@@ -272,7 +276,7 @@ Module mdlMain
                 End Try
                 Try
                     Dim _t As Byte = CByte(arr2(6))
-                    If _t < -5 And _t > 10 Then Throw New InvalidExpressionException
+                    If _t < -5 Or _t > 10 Then Throw New InvalidExpressionException
                     nRow(6) = _t
                 Catch
                     MsgBox("Неправильно указан рейтинг (" & _id & "), запись пропущена", MsgBoxStyle.Exclamation, "Ошибка в данных")
@@ -396,7 +400,7 @@ Module mdlMain
         Dim i, j As Integer
         Dim arr2() As String
         Dim nRow As DataRow
-        DB.Tables("Ware").BeginLoadData()
+        DB.Tables("Ranks").BeginLoadData()
         j = 0
         For i = 0 To arr.Length - 1
             If arr(i) = "" Then Continue For
@@ -421,7 +425,8 @@ Module mdlMain
         Dim a As Reflection.Assembly = Reflection.Assembly.GetExecutingAssembly
         Dim s As IO.Stream = a.GetManifestResourceStream("ComplexPlanner." & name)
         Dim inStreamReader As New IO.StreamReader(s, System.Text.Encoding.GetEncoding(1251))
-        Return inStreamReader.ReadToEnd()
+        GetResourceString = inStreamReader.ReadToEnd()
+        inStreamReader.Close()
     End Function
 
     Public Function GetRaseString(ByVal id As Byte) As String
@@ -452,4 +457,25 @@ Public Class MyTag
     End Sub
 
 
+End Class
+
+''' <summary>
+''' Lets LoadData and LoadTemplate read only the program's own types, the lists that hold them and
+''' the holders of their event handlers. Any other type in a file makes Deserialize throw.
+''' </summary>
+Public Class DataBinder
+    Inherits Runtime.Serialization.SerializationBinder
+
+    Private Shared Framework() As String = {"System.Collections.ArrayList", "System.DelegateSerializationHolder", _
+        "System.DelegateSerializationHolder+DelegateEntry", "System.Reflection.MemberInfoSerializationHolder"}
+
+    Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+        Dim t As Type = Nothing
+        Select Case New Reflection.AssemblyName(assemblyName).Name
+            Case GetType(DataBinder).Assembly.GetName.Name : t = GetType(DataBinder).Assembly.GetType(typeName)
+            Case "mscorlib" : If Array.IndexOf(Framework, typeName) >= 0 Then t = GetType(Object).Assembly.GetType(typeName)
+        End Select
+        If t Is Nothing Then Throw New Runtime.Serialization.SerializationException(typeName)
+        Return t
+    End Function
 End Class

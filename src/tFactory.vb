@@ -300,8 +300,8 @@ Public Class tFactory
 
     ''' <summary>
     ''' Changes the cycle of a factory that is already counted by adding the per-minute difference
-    ''' times Count to the totals. The difference uses the old _Cicle and the old BaseRes(0).Count,
-    ''' so those two are assigned last.
+    ''' times Count to the totals, and the difference for one factory to BaseRes. The difference
+    ''' uses the old _Cicle and the old BaseRes(0).Count, so those two are assigned last.
     ''' </summary>
     Protected Sub SetBaseParams2(ByVal cic As Integer, ByVal ProdCount As Integer, ByVal rescount As Integer, ByVal NewId As Integer)
         _ID = NewId
@@ -310,7 +310,7 @@ Public Class tFactory
         _ProdCount = ProdCount
         _MakePerMinute = _ProdCount / cic * 60
         _Resources(0).UsePerMinute += (rescount / cic - BaseRes(0).Count / _Cicle) * 60 * Me.Count
-        BaseRes(0).UsePerMinute += (rescount / cic - BaseRes(0).Count / _Cicle) * 60 * _Count
+        BaseRes(0).UsePerMinute += (rescount / cic - BaseRes(0).Count / _Cicle) * 60
         BaseRes(0).Count = rescount
         _Cicle = cic
     End Sub
@@ -396,9 +396,9 @@ End Class
                 Dim fact As tFactory = mdlMain.Complexes.GetComplex(CType(mdlMain.CurComplex.Tag, MyTag).index).GetFactory(MineId * 1000 + Value)
 
 
-                ' A mine at the new yield already exists in the complex, so this mine's count is
-                ' merged into it and this mine is removed without changing _Yeld.
-                If Not fact Is Nothing Then
+                ' Another mine at the new yield already exists in the complex, so this mine's count
+                ' is merged into it and this mine is removed without changing _Yeld.
+                If Not fact Is Nothing AndAlso fact IsNot Me Then
                     fact.Count += Count
                     fact.Product.OnBasePriceChanged()
                     mdlMain.Complexes.GetComplex(CType(mdlMain.CurComplex.Tag, MyTag).index).ComputeMake()

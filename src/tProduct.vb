@@ -49,7 +49,7 @@
 
 	''' <summary>
 	''' These tables are not serialized, so after deserialization they are Nothing. ClearFactory,
-	''' SetFactory and ComputeBasePrice recreate them before use.
+	''' SetFactory, ComputeBasePrice, MakePerMinute and ToString2 recreate them before use.
 	''' </summary>
 	<NonSerialized()> Private _fabs As New Hashtable
 	<NonSerialized()> Private _res As New Hashtable
@@ -61,6 +61,7 @@
 			End If
 			Dim T As Single = 0
 			Dim p As tFactory
+			If _fabs Is Nothing Then _fabs = New Hashtable
 
 			For Each p In _fabs.Values
 				T += p.MakePerMinute
@@ -315,6 +316,7 @@ exit1:
 	Public Overloads Function ToString2() As String
 		Dim s As String = String.Format("{0}{1}", Space(2), Name)
 		Dim F As tFactory
+		If _fabs Is Nothing Then _fabs = New Hashtable
 		Select Case _Type
 			Case WareType.Product
 				s &= String.Format(" (Доход от продажи: {0} шт/час по {1} кр = {2} кр/час){3}", _

@@ -36,6 +36,12 @@ Public Class FileTests
         Assert.Equal(Complexes(0).ToString2, Complexes(1).ToString2)
         Complexes(1).GetFactory(40).Count = 5
         Assert.NotEqual(Complexes(1).ToString2, Complexes(2).ToString2)
+        ' A file with an object of a type the program does not keep is not read.
+        Dim foreign As New Complex("Чужой", 0)
+        CType(foreign.Factories, IList).Add(New Version(1, 2))
+        file = IO.Path.GetTempFileName
+        foreign.SaveAsTemplate(file)
+        Assert.Null(LoadTemplate(file))
     End Sub
 
     <Fact> Public Sub ExportWritesEveryComplexReport()

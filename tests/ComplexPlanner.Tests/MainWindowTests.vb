@@ -80,5 +80,10 @@ Public Class MainWindowTests
         Assert.Equal("2xРудная шахта (x25)", CurComplex.Nodes(0).Text)
         Assert.Equal(1, Current.Factories.Count)
         Assert.DoesNotContain("(x30)", f.txtReport.Text)
+        ' Two mines move from yield 25 (15 cells a minute each) to 30 (18 each), then a third joins.
+        f.TV.SelectedNode = CurComplex.Nodes(0)
+        EditInGrid(f, "Содержание", "30")
+        Current.AddMine(30, 30)
+        Assert.Equal(3 * 18, CType(Current.Ware(2013), tProduct).UsePerMinute, 3)
     End Sub
 End Class
