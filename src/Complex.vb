@@ -839,7 +839,7 @@ Imports complexplanner.mdlMain
 
     End Sub
     Private Sub ComputeCrist(ByVal cr As tProduct)
-        Dim i As Integer, j As Integer, l As Integer
+        Dim i As Integer, l As Integer
 
         Dim tmp As New tFactoriesCollection
         For i = 0 To Me._Factories.Count - 1

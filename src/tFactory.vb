@@ -251,19 +251,15 @@ Public Class tFactory
             ' The wares start out holding the rates of one factory, so a count of 0 is treated as
             ' 1. For example, a base use of 3 per minute going from count 0 to 4 adds (4 - 1) * 3,
             ' giving 12.
-            Dim PostPend As String = ""
             If Not _Product Is Nothing Then
                 For i As Integer = 0 To _Resources.Count - 1
-                    Dim prod As tProduct = _Resources(i)
-                    prod.UsePerMinute += (Value - IIf(_Count = 0, 1, _Count)) * BaseRes(i).UsePerMinute
-                    prod = _Resources(i)
-                    prod.WareHouse += (Value - IIf(_Count = 0, 1, _Count)) * BaseRes(i).WareHouse
+                    _Resources(i).UsePerMinute += (Value - IIf(_Count = 0, 1, _Count)) * BaseRes(i).UsePerMinute
+                    _Resources(i).WareHouse += (Value - IIf(_Count = 0, 1, _Count)) * BaseRes(i).WareHouse
                 Next
-                Dim Prod2 As tProduct = _Product
-                Prod2.WareHouse += (Value - IIf(_Count = 0, 1, _Count)) * _WareHouse
+                _Product.WareHouse += (Value - IIf(_Count = 0, 1, _Count)) * _WareHouse
             End If
             _Count = Value
-            _Node.Text = String.Format("{0}" & "x" & "{1}{2}", _Count, Me._Name, PostPend)
+            _Node.Text = String.Format("{0}" & "x" & "{1}", _Count, Me._Name)
             ' Runs after _Count is updated so the price is worked out from the new totals.
             If Not _Product Is Nothing Then
                 Product.ComputeBasePrice()
