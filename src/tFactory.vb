@@ -106,11 +106,11 @@ Public Class tFactory
             _MakePerMinute = _ProdCount / _Cicle * 60
             _Product.MakeFactPerMinute = _MakePerMinute
             Dim id_res() As Integer = DirectCast(res(0)(11), Integer())
-            Dim ProdCount() As Integer = DirectCast(res(0)(12), Integer())
+            Dim ResCounts() As Integer = DirectCast(res(0)(12), Integer())
             Dim storVolume() As Integer = DirectCast(res(0)(13), Integer())
             _Resources = New tProductsCollection
             For i As Integer = 0 To id_res.Length - 1
-                Dim idx As Integer = _Resources.Add(New tProduct(id_res(i), ProdCount(i), storVolume(i)))
+                Dim idx As Integer = _Resources.Add(New tProduct(id_res(i), ResCounts(i), storVolume(i)))
                 _Resources(idx).UsePerMinute = _Resources(idx).Count / _Cicle * 60
                 _Resources(idx).Type = tProduct.WareType.Resource
             Next
