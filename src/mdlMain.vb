@@ -322,7 +322,7 @@ Module mdlMain
                     Try
                         Dim _ml As Integer = CInt(arr2(12))
                         Select Case _ml
-                            Case 1, 2, 5, 10
+                            Case tFactory.eFactoryType.S, tFactory.eFactoryType.M, tFactory.eFactoryType.L, tFactory.eFactoryType.XL
                                 nRow(17) = _ml
                             Case Else
                                 Throw New InvalidExpressionException
