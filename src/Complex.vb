@@ -232,8 +232,8 @@ Imports complexplanner.mdlMain
         End Get
         Set(ByVal Value As Single)
             CType(_Ware(_CurrentID), tProduct).Price = Value
-            ' Price keeps the entered value while BasePrice is capped at MaxPrice. For example,
-            ' entering 150 with MaxPrice 100 gives Price 150 and BasePrice 100.
+            ' Price and BasePrice are both capped at MaxPrice. For example, entering 150 with
+            ' MaxPrice 100 gives Price 100 and BasePrice 100.
             If Value > CType(_Ware(_CurrentID), tProduct).MaxPrice Then Value = CType(_Ware(_CurrentID), tProduct).MaxPrice
             CType(_Ware(_CurrentID), tProduct).BasePrice = Value
         End Set
